@@ -1,0 +1,15 @@
+Imports log4net
+Imports System.Reflection
+Namespace IO
+Public Class LoggingHelper
+    Friend Sub New()
+    End Sub
+    Public Shared Sub LoadEmbeddedConfig(ByVal assemblyNamespace As String, ByVal configFileName As String, ByVal asm As Assembly)
+        ' The resource name is built as namespace, dot, file name, which is the form used for
+        ' embedded resource names.
+        Dim configResource = asm.GetManifestResourceStream(Convert.ToString(assemblyNamespace + Convert.ToString(".")) + configFileName)
+        log4net.Config.XmlConfigurator.Configure(configResource)
+        configResource.Close()
+    End Sub
+End Class
+End Namespace
