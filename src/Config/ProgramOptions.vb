@@ -312,6 +312,14 @@ Public Class ProgramOptions
 
     Public Sub SaveGlobalChanges()
 
+        If _GlobalInitialized Then
+            If GlobalConfigList.Count > 0 Then
+                For Each GlobalOpt In GlobalConfigList
+                    SaveOptionsByObjectProperties(GlobalOpt, _GlobalProfile)
+                Next
+            End If
+        End If
+
     End Sub
 
 #End Region

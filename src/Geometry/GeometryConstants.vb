@@ -19,7 +19,8 @@ Public Module GeometryConstants
     End Enum
     ''' <summary>
     ''' Fixed value of 1E-7. It is public and module-level, so every caller shares one constant
-    ''' instead of its own literal.
+    ''' instead of its own literal. Default comparison tolerance: GeometryBase.CompTolerance starts
+    ''' at this value and goes back to it when set to zero.
     ''' </summary>
     Public Const DEF_TOL As Double = 0.0000001
 End Module

@@ -344,7 +344,7 @@ Public Class Logging
                     ' The line format is time, colon, the indent string repeated nIndent times,
                     ' then "(Module[Level]) text". With indent 2 and the default "  ", four spaces
                     ' come after the colon.
-                    PrintLine(nFreeFile, CStr(TimeOfDay) + ":" + StrDup(CInt(nIndent), mLogIndentChar) + "(" + sModule + "[" + CStr(nLevel) + "]) " + sText)
+                    PrintLine(nFreeFile, CStr(TimeOfDay) + ":" + Space(nIndent).Replace(" ", mLogIndentChar) + "(" + sModule + "[" + CStr(nLevel) + "]) " + sText)
                     '
                     FileClose(nFreeFile)
                 Catch oErr2

@@ -428,6 +428,10 @@ Public Class NLS
                         Else
                             If Token(icC).StartsWith("t") Then
                                 sLoc = sLoc & Convert.ToChar(9) & Token(icC).Substring(1)
+                            ElseIf Token(icC).StartsWith("l") Then         ' Linefeed special
+                                sLoc = sLoc & vbLf & Token(icC).Substring(1)
+                            ElseIf Token(icC).StartsWith("r") Then         ' Carriage return special
+                                sLoc = sLoc & vbCr & Token(icC).Substring(1)
                             Else
                                 '***Einbetten der Übergabeparameter, wenn vorhanden
                                 If Token(icC).StartsWith("(") Then
@@ -554,7 +558,7 @@ Public Class NLS
         ' A directory that does not exist, including an empty path, yields an empty name with no
         ' error text. LoadLangStrings adds no message for an empty name either, so LastError stays
         ' empty in that case.
-        If IO.Directory.Exists(Path) Then
+        If Directory.Exists(Path) Then
             'Sprache direkt suchen:
             Res = LangFileString(Appl, Culture)
             ' A path that comes through the LangFilePath setter already ends with a backslash, so
