@@ -3,7 +3,8 @@ Option Strict On
 Namespace Geometry
 ''' <summary>
 ''' Transformations of Matrix2D. A point is a row (x, y, 1): the result's element j is the sum over
-''' i of p(i) * _Matrix(i, j), so the translation stands in _Matrix(2, 0) and _Matrix(2, 1).
+''' i of p(i) * _Matrix(i, j), so the translation stands in _Matrix(2, 0) and _Matrix(2, 1), the last
+''' column as ToString prints it.
 ''' </summary>
 Partial Public Class Matrix2D
     Public Sub InitToIdentity()

@@ -244,7 +244,7 @@ Partial Public Class Point2D
             End If
         Else   'Vectors in opposit Directions
             If p - r1 >= 0.0 And q1 - p >= 0.0 Then  'compare to r
-                Return (r1 - Numer) / Denom
+                Return (Numer - q1) / Denom
             ElseIf r1 - p < 0.0 Then
                 Return -1.0
             Else
