@@ -52,6 +52,15 @@ Public Class ProgramOptionsTests
         Return po
     End Function
 
+    Private Shared Function OpenGlobal(ByVal globalFile As String, ByVal o As AppOptions, ByVal create As Boolean) As ProgramOptions
+        Dim po As New ProgramOptions("MyApp")
+        po.AddGlobalOption(o)
+        po.GlobalFileName = globalFile
+        po.GlobalOptType = ProgramOptions.OptTypeGlobal.OptTypeXML
+        Assert.True(po.InitializeGlobal(create), po.GlobalError)
+        Return po
+    End Function
+
     Private Shared Sub PrivateRoundTrip(ByVal store As ProgramOptions.OptTypePrivate, ByVal privatePath As String)
         Dim first As New AppOptions
         Dim po As ProgramOptions = OpenPrivate(store, privatePath, first)
@@ -104,19 +113,11 @@ Public Class ProgramOptionsTests
     Public Sub GlobalOptionsAreSaved()
         Dim file As String = Path.Combine(TestDir.Make(), "global.xml")
         Dim first As New AppOptions
-        Dim po As New ProgramOptions("MyApp")
-        po.AddGlobalOption(first)
-        po.GlobalFileName = file
-        po.GlobalOptType = ProgramOptions.OptTypeGlobal.OptTypeXML
-        Assert.True(po.InitializeGlobal(True), po.GlobalError)
+        Dim po As ProgramOptions = OpenGlobal(file, first, True)
         Change(first)
         po.SaveGlobalChanges()
         Dim second As New AppOptions
-        Dim other As New ProgramOptions("MyApp")
-        other.AddGlobalOption(second)
-        other.GlobalFileName = file
-        other.GlobalOptType = ProgramOptions.OptTypeGlobal.OptTypeXML
-        Assert.True(other.InitializeGlobal(False), other.GlobalError)
+        OpenGlobal(file, second, False)
         AssertChanged(second)
     End Sub
 
