@@ -354,9 +354,9 @@ Public Class ProgramOptions
                     tmp &= ".Config"
             End Select
 
-            ' With a rooted PrivatePath, tmp is already rooted and Path.Combine returns it
-            ' unchanged. For example, "C:\Cfg" and "App" with INI give "C:\Cfg\App.INI".
-            _PrivateFileName = Path.Combine(_PrivatePath, tmp)
+            ' tmp already holds the folder, rooted or relative. For example, "C:\Cfg" and
+            ' "App" with INI give "C:\Cfg\App.INI".
+            _PrivateFileName = tmp
 
         End If
 
@@ -513,7 +513,7 @@ Public Class ProgramOptions
                         Else
                             Dim TmpVal As Double = 0
                             If Double.TryParse(ValueObj.ToString,
-                                System.Globalization.NumberStyles.Number, elCI, TmpVal) Then
+                                System.Globalization.NumberStyles.Float, elCI, TmpVal) Then
                                 ReturnValue = TmpVal
                             End If
 
@@ -526,7 +526,7 @@ Public Class ProgramOptions
                         Else
                             Dim TmpVal As Single = 0
                             If Double.TryParse(ValueObj.ToString,
-                                System.Globalization.NumberStyles.Number, elCI, TmpVal) Then
+                                System.Globalization.NumberStyles.Float, elCI, TmpVal) Then
                                 ReturnValue = TmpVal
                             End If
 

@@ -122,6 +122,24 @@ Public Class ProgramOptionsTests
     End Sub
 
     <Fact>
+    Public Sub RelativeFolderKeepsSmallDouble()
+        Dim oldDir As String = Environment.CurrentDirectory
+        Environment.CurrentDirectory = TestDir.Make()
+        Try
+            Dim first As New AppOptions
+            Dim po As ProgramOptions = OpenPrivate(ProgramOptions.OptTypePrivate.OptTypeIni, "cfg", first)
+            first.Ratio = 0.00001
+            po.SaveUserChanges()
+            Assert.True(File.Exists(Path.Combine("cfg", "MyApp.INI")))
+            Dim second As New AppOptions
+            OpenPrivate(ProgramOptions.OptTypePrivate.OptTypeIni, "cfg", second)
+            Assert.Equal(0.00001, second.Ratio)
+        Finally
+            Environment.CurrentDirectory = oldDir
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub MissingPathsGiveErrors()
         Dim po As New ProgramOptions("MyApp")
         po.AddPrivateOption(New AppOptions)
