@@ -76,6 +76,7 @@ Public Class Logging
             Select Case Value
                 Case LogMethod.LogToTextfile
                     mLogFileName = ""
+                    mLogMethod = Value
                 Case Else
                     mLogMethod = LogMethod.LogToTextfile
                     mLogFileName = ""

@@ -35,6 +35,17 @@ Public Class LoggingTests
     End Sub
 
     <Fact>
+    Public Sub DebugOnlyLoggerSwitchesToTextfile()
+        Dim log As New Logging(Logging.LogMethod.LogDebugOnly)
+        log.LoggingMethod = Logging.LogMethod.LogToTextfile
+        log.LoggingFilename = Path.Combine(TestDir.Make(), "test.log")
+        log.StartLog("MyApp")
+        log.WriteLog(0, "kept")
+        Assert.Equal(Logging.LogMethod.LogToTextfile, log.LoggingMethod)
+        Assert.Contains(File.ReadAllLines(log.LoggingFilename), Function(l) l.EndsWith(" kept"))
+    End Sub
+
+    <Fact>
     Public Sub StartLogWithLevelZeroWritesOffHeader()
         Dim log As Logging = NewLog(TestDir.Make())
         log.LoggingLevelMax = 0
