@@ -279,10 +279,11 @@ Public Class ProgramOptions
     Public Sub ReadUserChanges()
 
         If PrivatConfigList.Count > 0 Then
+            _ErrPrivateString = ""
             For Each PrivatOpt In PrivatConfigList
                 Try
                     ' Re-reads without creating defaults. An error clears PrivateInitialized,
-                    ' which then blocks SaveUserChanges.
+                    ' which then blocks SaveUserChanges until a later read succeeds.
                     ReadOptionsByObjectProperties(PrivatOpt, _PrivateProfile, False)
                 Catch ex As Exception
                     _ErrPrivateString = ex.Message
@@ -485,25 +486,25 @@ Public Class ProgramOptions
                         Try
                             ReturnValue = TheProfile.GetValue(ProfileSect, ProfileEntry, DefaultValue)
                         Catch ex As Exception
-                            ' nothing
+                            ReturnValue = DefaultValue
                         End Try
                     Case "Int64"
                         Try
                             ReturnValue = CLng(TheProfile.GetValue(ProfileSect, ProfileEntry, DefaultValue))
                         Catch ex As Exception
-                            ' nothing
+                            ReturnValue = DefaultValue
                         End Try
                     Case "Int16"
                         Try
                             ReturnValue = CShort(TheProfile.GetValue(ProfileSect, ProfileEntry, DefaultValue))
                         Catch ex As Exception
-                            ' nothing
+                            ReturnValue = DefaultValue
                         End Try
                     Case "Byte"
                         Try
                             ReturnValue = CByte(TheProfile.GetValue(ProfileSect, ProfileEntry, DefaultValue))
                         Catch ex As Exception
-                            ' nothing
+                            ReturnValue = DefaultValue
                         End Try
                     Case "Double"
                         Dim elCI As CultureInfo = CultureInfo.InvariantCulture
@@ -515,6 +516,8 @@ Public Class ProgramOptions
                             If Double.TryParse(ValueObj.ToString,
                                 System.Globalization.NumberStyles.Float, elCI, TmpVal) Then
                                 ReturnValue = TmpVal
+                            Else
+                                ReturnValue = DefaultValue
                             End If
 
                         End If
@@ -528,6 +531,8 @@ Public Class ProgramOptions
                             If Double.TryParse(ValueObj.ToString,
                                 System.Globalization.NumberStyles.Float, elCI, TmpVal) Then
                                 ReturnValue = TmpVal
+                            Else
+                                ReturnValue = DefaultValue
                             End If
 
                         End If
@@ -556,6 +561,8 @@ Public Class ProgramOptions
                         Dim ValDate As Object = #1/1/1900#
                         If DateTime.TryParse(ValueObj.ToString, localCI, DateTimeStyles.None, ValDate) Then
                             ReturnValue = ValDate
+                        Else
+                            ReturnValue = DefaultValue
                         End If
                     End If
                 End If
@@ -640,7 +647,7 @@ Public Class ProgramOptions
                                 Case Else
                                     ' Outside XML profiles, nested objects go through
                                     ' XmlSerializer on their runtime type. INI profiles are
-                                    ' excluded from this path.
+                                    ' excluded from this path and keep the default.
                                     If ValType.IsSerializable And TheProfile.GetType.ToString <> "AMS.Profile.Ini" Then
                                         Dim SerializeValue As Object = TheProfile.GetValue(ProfileSect, ProfileEntry)
                                         Dim SerializeObj As New XmlSerializer(DefaultValue.GetType)
@@ -660,6 +667,8 @@ Public Class ProgramOptions
                                                 Err.Raise(5, , "Value has wrong serialization: " & SerializeValue)
                                             End Try
                                         End If
+                                    Else
+                                        ReturnValue = DefaultValue
                                     End If
                             End Select
                         Else
@@ -729,6 +738,11 @@ Public Class ProgramOptions
                                 SetProfileValueByType(TheProfile, ProfileSect, ProfileEntry & ListNo.ToString, elem)
                                 ListNo += 1
                             Next
+                            ' Entries left from a longer list would be read back as elements.
+                            Do While TheProfile.HasEntry(ProfileSect, ProfileEntry & ListNo.ToString)
+                                TheProfile.RemoveEntry(ProfileSect, ProfileEntry & ListNo.ToString)
+                                ListNo += 1
+                            Loop
                         ElseIf Not ValType.IsAbstract Then
                             ' The "{TypeName}" marker makes the bare entry exist, so the presence
                             ' check succeeds for nested objects. On non-XML profiles the

@@ -175,7 +175,8 @@ Public Class Area2D
         _YMin = Posy : _YMax = Posy + h
     End Sub
     Public Sub Copy(ByVal Source As Area2D)
-        ' The _areadefined flag of this instance is kept, not taken from Source.
+        ' The _areadefined flag is taken from Source as well.
+        _areadefined = Source._areadefined
         _XMin = Source.XMin
         _XMax = Source.XMax
         _YMin = Source.YMin

@@ -184,7 +184,7 @@ Namespace Geometry
                 If IsZero(lDist) Then
                     Return 0
                 Else
-                    Return lDist / SCrossU.Length
+                    Return System.Math.Abs(lDist) / SCrossU.Length
                 End If
             End If
         End Function

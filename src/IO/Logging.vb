@@ -74,7 +74,7 @@ Public Class Logging
             ' Every assignment clears the file name, so LoggingFilename must be set after this
             ' property.
             Select Case Value
-                Case LogMethod.LogToTextfile
+                Case LogMethod.LogToTextfile, LogMethod.LogDebugOnly
                     mLogFileName = ""
                     mLogMethod = Value
                 Case Else
@@ -281,7 +281,7 @@ Public Class Logging
                     PrintLine(nFreeFile, "")
                     FileClose(nFreeFile)
                 Catch oErr
-                    '
+                    FileClose(nFreeFile)
                 End Try
                 'Eventuellen Eintrag schreiben: Anwendung laeuft.
             Else
@@ -303,7 +303,7 @@ Public Class Logging
                     PrintLine(nFreeFile, "-------------------------------------------------------")
                     FileClose(nFreeFile)
                 Catch oErr
-                    '
+                    FileClose(nFreeFile)
                 End Try
             End If
         End If
@@ -349,7 +349,7 @@ Public Class Logging
                     '
                     FileClose(nFreeFile)
                 Catch oErr2
-                    '
+                    FileClose(nFreeFile)
                 End Try
                 'Eventuellen Eintrag schreiben: wird nicht geloggt
             Else

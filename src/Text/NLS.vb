@@ -571,15 +571,15 @@ Public Class NLS
                 Try
                     ' When several files match, each iteration overwrites the result, so the last
                     ' file Directory.GetFiles returns wins. Exceptions here, such as a culture too
-                    ' short for LangSearchFileString, are swallowed and leave an empty name with
-                    ' no error text.
+                    ' short for LangSearchFileString, leave an empty name and their message in
+                    ' LastError.
                     For Each fs As String In Directory.GetFiles(Path, LangSearchFileString(Appl, Culture), SearchOption.TopDirectoryOnly)
                         h = New FileInfo(fs)
                         LangFile = h.Name
-                        ' The culture is read back as the five characters before .txt in the full
-                        ' path, so C:\data\Demo_lan_de-AT.txt gives de-AT, which BuildLangFileName
-                        ' then adopts as the language.
-                        ResultCulture = fs.Substring(fs.IndexOf(".txt") - 5, 5)
+                        ' The culture is read back as the five characters before the last .txt in
+                        ' the full path, so C:\data\Demo_lan_de-AT.txt gives de-AT, which
+                        ' BuildLangFileName then adopts as the language.
+                        ResultCulture = fs.Substring(fs.LastIndexOf(".txt") - 5, 5)
                     Next
                     If LangFile = "" Then
                         _LastError = "No file found, looking for:" & CRLF &
@@ -589,6 +589,8 @@ Public Class NLS
                         _LastErrorCode = NLERR_NO_FILE_FOUND
                     End If
                 Catch ex As Exception
+                    _LastError = ex.Message
+                    _LastErrorCode = NLERR_NO_FILE_FOUND
                 End Try
             End If
         End If
@@ -711,8 +713,8 @@ Public Class NLS
                     Do Until sLine Is Nothing
                         iLineNumber += 1
                         If Not IsCommentLine(sLine, cToken) Then
-                            'mit "==" als Value(1) auch kombinierte Keys einbaubar, z.B. x=1==xx, dabei ist nur = interpretierbar
-                            cLineValues = sLine.Split(New Char() {"="c})
+                            'nur das erste = trennt Key und Text, z.B. x=1==xx ergibt Key x mit Text 1==xx
+                            cLineValues = sLine.Split(New Char() {"="c}, 2)
                             ' A section header is a line without an equals sign that starts with [
                             ' in its first column. An indented header, and any other line without
                             ' =, including blank lines, is ignored.

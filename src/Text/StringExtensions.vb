@@ -93,9 +93,9 @@ Public Module StringExtensions
             End If
 
         Catch ex As Exception
-
+            startIndex = -1
         End Try
-        ' An exception inside the Try is swallowed and yields an empty token.
+        ' An exception inside the Try is swallowed and yields an empty token with startIndex -1.
         Return MarkedToken
     End Function
 

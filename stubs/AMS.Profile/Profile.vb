@@ -20,6 +20,8 @@ Namespace AMS.Profile
 
         Public MustOverride Sub SetValue(ByVal section As String, ByVal entry As String, ByVal value As Object)
 
+        Public MustOverride Sub RemoveEntry(ByVal section As String, ByVal entry As String)
+
         Public Function HasEntry(ByVal section As String, ByVal entry As String) As Boolean
             Return GetValue(section, entry) IsNot Nothing
         End Function
@@ -75,6 +77,14 @@ Namespace AMS.Profile
             File.WriteAllLines(Name, lines)
         End Sub
 
+        Public Overrides Sub RemoveEntry(ByVal section As String, ByVal entry As String)
+            Dim lines As List(Of String) = ReadLines()
+            Dim i As Integer = FindEntry(lines, section, entry)
+            If i < 0 Then Return
+            lines.RemoveAt(i)
+            File.WriteAllLines(Name, lines)
+        End Sub
+
         Private Function ReadLines() As List(Of String)
             If File.Exists(Name) Then Return New List(Of String)(File.ReadAllLines(Name))
             Return New List(Of String)
@@ -111,6 +121,14 @@ Namespace AMS.Profile
         Public Overrides Sub SetValue(ByVal section As String, ByVal entry As String, ByVal value As Object)
             Dim doc As XmlDocument = Load()
             WriteNode(FindEntry(doc, section, entry, True), AsText(value))
+            doc.Save(Name)
+        End Sub
+
+        Public Overrides Sub RemoveEntry(ByVal section As String, ByVal entry As String)
+            Dim doc As XmlDocument = Load()
+            Dim node As XmlElement = FindEntry(doc, section, entry, False)
+            If node Is Nothing Then Return
+            node.ParentNode.RemoveChild(node)
             doc.Save(Name)
         End Sub
 
@@ -220,6 +238,12 @@ Namespace AMS.Profile
         Public Overrides Sub SetValue(ByVal section As String, ByVal entry As String, ByVal value As Object)
             Using key As Microsoft.Win32.RegistryKey = _root.CreateSubKey(_subKeyPath & "\" & section)
                 key.SetValue(entry, AsText(value))
+            End Using
+        End Sub
+
+        Public Overrides Sub RemoveEntry(ByVal section As String, ByVal entry As String)
+            Using key As Microsoft.Win32.RegistryKey = _root.OpenSubKey(_subKeyPath & "\" & section, True)
+                If key IsNot Nothing Then key.DeleteValue(entry, False)
             End Using
         End Sub
     End Class

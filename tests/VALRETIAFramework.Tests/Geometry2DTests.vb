@@ -101,6 +101,9 @@ Public Class Geometry2DTests
         Assert.True(a.IsAreaOutside(touching))
         Dim sum As Area2D = a + touching
         Assert.True(sum = New Area2D(-1, 0, 4, 5))
+        Dim copy As New Area2D
+        copy.Copy(sum)
+        Assert.True(copy = sum)
         Assert.False(New Area2D(1, 1, 0, 0).IsValidArea)
     End Sub
 

@@ -43,6 +43,8 @@ Public Class LoggingTests
         log.WriteLog(0, "kept")
         Assert.Equal(Logging.LogMethod.LogToTextfile, log.LoggingMethod)
         Assert.Contains(File.ReadAllLines(log.LoggingFilename), Function(l) l.EndsWith(" kept"))
+        log.LoggingMethod = Logging.LogMethod.LogDebugOnly
+        Assert.Equal(Logging.LogMethod.LogDebugOnly, log.LoggingMethod)
     End Sub
 
     <Fact>
@@ -67,5 +69,6 @@ Public Class LoggingTests
         Dim writer As New StringWriter
         mem.Layout.Format(writer, events(events.Length - 1))
         Assert.Equal("---hello", writer.ToString())
+        Assert.Throws(Of ArgumentException)(Sub() LoggingHelper.LoadEmbeddedConfig("VALRETIA.Framework.Tests", "missing.config", Assembly.GetExecutingAssembly()))
     End Sub
 End Class

@@ -34,6 +34,7 @@ Public Class MathTextTests
     Public Sub MarkedTokensCollectsAll()
         Assert.Equal(New List(Of String) From {"1", "2", "", "3"}, "bla<que>1</que> <que>2</que><que></que> vvv<que>3</que>x".MarkedTokens("<que>", "</que>"))
         Assert.Equal(New List(Of String) From {"x", "y"}, "a|x|b|y".MarkedTokens("|"))
+        Assert.Empty(CStr(Nothing).MarkedTokens("|"))
     End Sub
 
     <Fact>

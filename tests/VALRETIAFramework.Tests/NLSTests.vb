@@ -11,6 +11,7 @@ Public Class NLSTests
             "   ' indented comment=ignored",
             "Lines=a\nb\tc\sd\\e\*hidden",
             "Max=12",
+            "Formula=a=b",
             "Bad=12a",
             "Gap=\(5)x",
             "Text1 =spaced"})
@@ -21,7 +22,8 @@ Public Class NLSTests
     Public Sub LoadsFileAndTranslates()
         Dim nls As New NLS("Demo", "de-DE", LangDir("de-DE"))
         Assert.Equal("Demo_lan_de-DE.txt", nls.LangFileName)
-        Assert.Equal(7, nls.TranslationsCount)
+        Assert.Equal(8, nls.TranslationsCount)
+        Assert.Equal("a=b", nls.NLTranslate("prof", "formula"))
         Assert.Equal("Bereich (1), Bild 4.", nls.NLTranslate("PROF", "Modul1", "1", "4"))
         Assert.Equal("before any section", nls.NLTranslate("", "top"))
         Assert.Equal("a" & Environment.NewLine & "b" & vbTab & "c d\e", nls.NLTranslate("prof", "LINES"))
@@ -72,6 +74,6 @@ Public Class NLSTests
         Dim nls As New NLS("Demo", "de-DE", LangDir("de-DE"))
         nls.Language = "fr-FR"
         Assert.Equal("de-DE", nls.Language)
-        Assert.Equal(7, nls.TranslationsCount)
+        Assert.Equal(8, nls.TranslationsCount)
     End Sub
 End Class

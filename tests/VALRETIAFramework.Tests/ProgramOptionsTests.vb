@@ -7,6 +7,10 @@ Public Class ProgramOptionsTests
         Fast
     End Enum
 
+    Public Class Pos
+        Public Property X As Integer = 3
+    End Class
+
     Public Class AppOptions
         <Category("General")>
         Public Property Title As String = "default"
@@ -17,6 +21,7 @@ Public Class ProgramOptionsTests
         Public Property Speed As Mode = Mode.Slow
         Public Property Stamp As DateTime = New DateTime(2000, 1, 1)
         Public Property Files As New List(Of String)
+        Public Property Place As New Pos
         <Browsable(False)>
         Public Property Hidden As String = "not stored"
     End Class
@@ -41,6 +46,7 @@ Public Class ProgramOptionsTests
         Assert.Equal(New DateTime(2026, 12, 24, 15, 30, 0), o.Stamp)
         Assert.Equal(New List(Of String) From {"a.txt", "b.txt"}, o.Files)
         Assert.Equal("not stored", o.Hidden)
+        Assert.Equal(3, o.Place.X)
     End Sub
 
     Private Shared Function OpenPrivate(ByVal store As ProgramOptions.OptTypePrivate, ByVal privatePath As String, ByVal o As AppOptions) As ProgramOptions
@@ -68,7 +74,7 @@ Public Class ProgramOptionsTests
         Change(first)
         po.SaveUserChanges()
         Dim second As New AppOptions
-        OpenPrivate(store, privatePath, second)
+        Dim po2 As ProgramOptions = OpenPrivate(store, privatePath, second)
         AssertChanged(second)
         ' ReadUserChanges takes back what another instance saved.
         Dim third As New AppOptions
@@ -76,6 +82,12 @@ Public Class ProgramOptionsTests
         po.AddPrivateOption(third)
         po.ReadUserChanges()
         Assert.Equal("changed", third.Title)
+        ' A shorter list leaves no old element behind.
+        second.Files.RemoveAt(0)
+        po2.SaveUserChanges()
+        Dim fourth As New AppOptions
+        OpenPrivate(store, privatePath, fourth)
+        Assert.Equal(New List(Of String) From {"b.txt"}, fourth.Files)
     End Sub
 
     <Fact>
@@ -137,6 +149,25 @@ Public Class ProgramOptionsTests
         Finally
             Environment.CurrentDirectory = oldDir
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub SaveWorksAgainAfterReadErrorIsGone()
+        Dim dir As String = TestDir.Make()
+        Dim first As New AppOptions
+        Dim po As ProgramOptions = OpenPrivate(ProgramOptions.OptTypePrivate.OptTypeXML, dir, first)
+        Dim store As String = Path.Combine(dir, "MyApp.XML")
+        Dim good As String = File.ReadAllText(store)
+        File.WriteAllText(store, "<broken")
+        po.ReadUserChanges()
+        Assert.NotEqual("", po.PrivateError)
+        File.WriteAllText(store, good)
+        po.ReadUserChanges()
+        first.Title = "saved"
+        po.SaveUserChanges()
+        Dim second As New AppOptions
+        OpenPrivate(ProgramOptions.OptTypePrivate.OptTypeXML, dir, second)
+        Assert.Equal("saved", second.Title)
     End Sub
 
     <Fact>
