@@ -370,7 +370,6 @@ Public Class ProgramOptions
     ''' <param name="ThisProfile">profile to use</param>
     Private Sub ReadOptionsByObjectProperties(ByVal Opt As Object, ByVal ThisProfile As Profile, ByVal CreateValue As Boolean)
 
-        Dim ObjType As Type = Opt.GetType
         Dim ObjCategorie As String = ""
         Dim ListOfProperties As PropertyDescriptorCollection = TypeDescriptor.GetProperties(Opt)
 
@@ -398,7 +397,6 @@ Public Class ProgramOptions
 
     Private Sub SaveOptionsByObjectProperties(ByVal Opt As Object, ByVal ThisProfile As Profile)
 
-        Dim ObjType As Type = Opt.GetType
         Dim ObjCategorie As String = ""
         Dim ListOfProperties As PropertyDescriptorCollection = TypeDescriptor.GetProperties(Opt)
 
@@ -800,7 +798,6 @@ Public Class ProgramOptions
 
 #Region "private Vars"
 
-    Private _PrivateRegKey As String = ""
     Private _PrivateProfile As Profile
     Private _GlobalProfile As Profile
 

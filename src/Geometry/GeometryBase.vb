@@ -16,7 +16,7 @@ Namespace Geometry
         ''' <summary>
         ''' The comparison is strict. With the default tolerance, 1E-7 is not zero but 9E-8 is.
         ''' </summary>
-        Friend Shared Function IsZero(ByVal x As Double)
+        Friend Shared Function IsZero(ByVal x As Double) As Boolean
             Return (System.Math.Abs(x) < _CompTolerance)
         End Function
 

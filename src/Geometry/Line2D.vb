@@ -77,12 +77,12 @@ Public Class Line2D
     Public Overrides Function ToString() As String
         Return "{N:" + N.ToString + ";" + _
                 c.ToString + ";U:" + U.ToString + ";V:" + V.ToString + ";" + _
-                CType(IIf(Normalized, "Norm", "NotNorm"), String) + "}"
+                If(Normalized, "Norm", "NotNorm") + "}"
     End Function
     Public Function ToStringFormat(ByVal Format As String) As String
         Return "{N:" + N.ToStringFormat(Format) + ";" + _
                 c.ToString(Format) + ";U:" + U.ToStringFormat(Format) + ";V:" + V.ToStringFormat(Format) + ";" + _
-                CType(IIf(Normalized, "Norm", "NotNorm"), String) + "}"
+                If(Normalized, "Norm", "NotNorm") + "}"
     End Function
     ''' <summary>
     ''' Implicit Form of Line N*U + c = 0

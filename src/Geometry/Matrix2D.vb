@@ -90,7 +90,6 @@ Partial Public Class Matrix2D
         Dim col, row As Short
         Dim sb As New StringBuilder
         If Multiline Then
-            sb = New StringBuilder
             Dim tmp As String
             ' Every cell is padded to the longest formatted value plus one space, so columns line
             ' up. If the longest is "12.50", each cell takes 6 characters, including trailing

@@ -11,7 +11,7 @@ Partial Public Class Matrix2D
         Dim col, row As Short
         For row = 0 To 2
             For col = 0 To 2
-                _Matrix(col, row) = CDbl(IIf(col = row, 1.0, 0.0))
+                _Matrix(col, row) = If(col = row, 1.0, 0.0)
             Next col
         Next row
     End Sub
@@ -42,7 +42,7 @@ Partial Public Class Matrix2D
         Dim col, row As Short
         For row = 0 To 2
             For col = 0 To 2
-                If Not CBool(IsZero(a._Matrix(col, row) - b._Matrix(col, row))) Then Return False
+                If Not IsZero(a._Matrix(col, row) - b._Matrix(col, row)) Then Return False
             Next col
         Next row
         Return True

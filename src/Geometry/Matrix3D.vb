@@ -108,7 +108,6 @@ Namespace Geometry
             Dim CellString As String
             Dim FieldLength As Integer
             If (Multiline) Then
-                sb = New System.Text.StringBuilder
                 FieldLength = 0
                 For j = 0 To 3
                     For i = 0 To 3

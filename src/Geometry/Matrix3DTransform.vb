@@ -67,25 +67,25 @@ Namespace Geometry
             Dim w(,) As Double = CType(a._Matrix.Clone, Double(,))
             Dim i, j, k, p As Short
             Dim f As Double
-            For k = 0 To CShort(n - 1)
+            For k = 0 To n - 1
                 p = k
-                For i = CShort(k + 1) To CShort(n - 1)
+                For i = k + 1 To n - 1
                     If System.Math.Abs(w(i, k)) > System.Math.Abs(w(p, k)) Then p = i
                 Next
                 If IsZero(w(p, k)) Then Return False
-                For j = 0 To CShort(n - 1)
+                For j = 0 To n - 1
                     f = w(k, j) : w(k, j) = w(p, j) : w(p, j) = f
                     f = b._Matrix(k, j) : b._Matrix(k, j) = b._Matrix(p, j) : b._Matrix(p, j) = f
                 Next
                 f = w(k, k)
-                For j = 0 To CShort(n - 1)
+                For j = 0 To n - 1
                     w(k, j) /= f
                     b._Matrix(k, j) /= f
                 Next
-                For i = 0 To CShort(n - 1)
+                For i = 0 To n - 1
                     If i <> k Then
                         f = w(i, k)
-                        For j = 0 To CShort(n - 1)
+                        For j = 0 To n - 1
                             w(i, j) -= f * w(k, j)
                             b._Matrix(i, j) -= f * b._Matrix(k, j)
                         Next

@@ -68,8 +68,8 @@ Partial Public Class Point2D
                 Return phi
             End If
             phi = System.Math.Atan(ty / tx)               'phi IS ALWAYS in the range of +- PI/2
-            If phi < 0 Then phi += CDbl(System.Math.PI)   'ensure that phi is >=0
-            If ty < 0 Then phi += CDbl(System.Math.PI)    'Third  or Fourth Quadrant
+            If phi < 0 Then phi += System.Math.PI   'ensure that phi is >=0
+            If ty < 0 Then phi += System.Math.PI    'Third  or Fourth Quadrant
             Return phi
 
         End Get
@@ -177,8 +177,8 @@ Partial Public Class Point2D
             Return phi
         End If
         phi = System.Math.Atan(ty / tx)               'phi IS ALWAYS in the range of +- PI/2
-        If phi < 0 Then phi += CDbl(System.Math.PI)   'ensure that phi is >=0
-        If ty < 0 Then phi += CDbl(System.Math.PI)    'Third  or Fourth Quadrant
+        If phi < 0 Then phi += System.Math.PI   'ensure that phi is >=0
+        If ty < 0 Then phi += System.Math.PI    'Third  or Fourth Quadrant
         Return phi
     End Function
     Public Function PointPositonToVectorAngle(ByRef pTest As Point2D, ByRef alpha As Double) As GeometryConstants.PointPositionLine

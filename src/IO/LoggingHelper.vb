@@ -7,7 +7,7 @@ Public Class LoggingHelper
     Public Shared Sub LoadEmbeddedConfig(ByVal assemblyNamespace As String, ByVal configFileName As String, ByVal asm As Assembly)
         ' The resource name is built as namespace, dot, file name, which is the form used for
         ' embedded resource names.
-        Dim configResource = asm.GetManifestResourceStream(Convert.ToString(assemblyNamespace + Convert.ToString(".")) + configFileName)
+        Dim configResource = asm.GetManifestResourceStream(assemblyNamespace & "." & configFileName)
         If configResource Is Nothing Then Throw New ArgumentException("Embedded resource not found: " & assemblyNamespace & "." & configFileName, "configFileName")
         log4net.Config.XmlConfigurator.Configure(configResource)
         configResource.Close()

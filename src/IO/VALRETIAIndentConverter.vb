@@ -29,13 +29,13 @@ Public Class VALRETIAIndentConverter
     ''' all instances, and an Indent above Integer.MaxValue makes CInt throw an OverflowException.
     ''' </summary>
     Protected Overrides Sub Convert(ByVal writer As TextWriter, ByVal loggingEvent As log4net.Core.LoggingEvent)
-        For i As Integer = &H1 To CInt(Indent) Step 1
+        For i As Integer = 1 To CInt(Indent)
             writer.Write(IndentChar)
         Next i
     End Sub
 
     Protected Overrides Sub Convert(ByVal writer As TextWriter, ByVal state As Object)
-        For i As Integer = &H1 To CInt(Indent) Step 1
+        For i As Integer = 1 To CInt(Indent)
             writer.Write(IndentChar)
         Next i
     End Sub

@@ -279,7 +279,6 @@ Public Class NLS
         ' Builds the name without touching any field or the disk, so the file need not exist.
         ' Example: Demo with an empty language gives Demo_lan_de-DE.txt; an empty or Nothing
         ' appName gives Nothing.
-        Dim ResultCulture As String = ""
         Dim Result As String = Nothing
         If Not String.IsNullOrEmpty(appName) Then
 

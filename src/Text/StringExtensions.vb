@@ -147,8 +147,7 @@ Public Module StringExtensions
         ' omitted end marker is not replaced by the start marker, so only the start marker
         ' followed by the name is matched. Example: Hi <q>n</q> with name n, markers <q> and </q>,
         ' and replacement Ann gives Hi Ann.
-        Dim output As String = thisString.Replace(startMarker & tokenName & endMarker, replacementText)
-        Return output
+        Return thisString.Replace(startMarker & tokenName & endMarker, replacementText)
 
     End Function
 End Module
