@@ -14,8 +14,8 @@ Public Class Logging
     ' * ob in eine Datei <LogToTextFile> geloggt werden soll.
     '*
     Public Enum LogMethod As Short
-        LogDebugOnly = &H0
-        LogToTextfile = &H1
+        LogDebugOnly = 0
+        LogToTextfile = 1
     End Enum
 
     Private mLogMethod As LogMethod
@@ -23,7 +23,7 @@ Public Class Logging
     Private mLogLevel As Integer = 0
     Private mLogEnterLevel As Integer   'LogLevel zum Zeitpunkt "Enter Module"
     Private mLogIndent As Short = 0
-    Private mLogIndentChar As String = "  "
+    Private mLogIndentString As String = "  "
     Private mLogFileName As String = ""
     Private mLogModule As String = ""
 
@@ -117,10 +117,10 @@ Public Class Logging
     '>>>--------------------------------------------------------------
     Public Property LoggingIndentString() As String
         Get
-            Return mLogIndentChar
+            Return mLogIndentString
         End Get
         Set(ByVal Value As String)
-            mLogIndentChar = Value
+            mLogIndentString = Value
         End Set
     End Property
 
@@ -345,7 +345,7 @@ Public Class Logging
                     ' The line format is time, colon, the indent string repeated nIndent times,
                     ' then "(Module[Level]) text". With indent 2 and the default "  ", four spaces
                     ' come after the colon.
-                    PrintLine(nFreeFile, CStr(TimeOfDay) + ":" + Space(nIndent).Replace(" ", mLogIndentChar) + "(" + sModule + "[" + CStr(nLevel) + "]) " + sText)
+                    PrintLine(nFreeFile, CStr(TimeOfDay) + ":" + Space(nIndent).Replace(" ", mLogIndentString) + "(" + sModule + "[" + CStr(nLevel) + "]) " + sText)
                     '
                     FileClose(nFreeFile)
                 Catch oErr2
