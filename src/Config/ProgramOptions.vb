@@ -477,32 +477,33 @@ Public Class ProgramOptions
             ' return default value
             ReturnValue = DefaultValue
         Else
-            ReturnValue = Nothing
+            ' A value that cannot be read or converted below keeps the default.
+            ReturnValue = DefaultValue
             If ValType.IsPrimitive Then
                 Select Case ValType.Name
                     Case "Int32", "Boolean"
                         Try
                             ReturnValue = TheProfile.GetValue(ProfileSect, ProfileEntry, DefaultValue)
                         Catch ex As Exception
-                            ReturnValue = DefaultValue
+                            ' nothing
                         End Try
                     Case "Int64"
                         Try
                             ReturnValue = CLng(TheProfile.GetValue(ProfileSect, ProfileEntry, DefaultValue))
                         Catch ex As Exception
-                            ReturnValue = DefaultValue
+                            ' nothing
                         End Try
                     Case "Int16"
                         Try
                             ReturnValue = CShort(TheProfile.GetValue(ProfileSect, ProfileEntry, DefaultValue))
                         Catch ex As Exception
-                            ReturnValue = DefaultValue
+                            ' nothing
                         End Try
                     Case "Byte"
                         Try
                             ReturnValue = CByte(TheProfile.GetValue(ProfileSect, ProfileEntry, DefaultValue))
                         Catch ex As Exception
-                            ReturnValue = DefaultValue
+                            ' nothing
                         End Try
                     Case "Double"
                         Dim elCI As CultureInfo = CultureInfo.InvariantCulture
@@ -514,8 +515,6 @@ Public Class ProgramOptions
                             If Double.TryParse(ValueObj.ToString,
                                 System.Globalization.NumberStyles.Float, elCI, TmpVal) Then
                                 ReturnValue = TmpVal
-                            Else
-                                ReturnValue = DefaultValue
                             End If
 
                         End If
@@ -529,8 +528,6 @@ Public Class ProgramOptions
                             If Double.TryParse(ValueObj.ToString,
                                 System.Globalization.NumberStyles.Float, elCI, TmpVal) Then
                                 ReturnValue = TmpVal
-                            Else
-                                ReturnValue = DefaultValue
                             End If
 
                         End If
@@ -559,8 +556,6 @@ Public Class ProgramOptions
                         Dim ValDate As Object = #1/1/1900#
                         If DateTime.TryParse(ValueObj.ToString, localCI, DateTimeStyles.None, ValDate) Then
                             ReturnValue = ValDate
-                        Else
-                            ReturnValue = DefaultValue
                         End If
                     End If
                 End If
@@ -665,8 +660,6 @@ Public Class ProgramOptions
                                                 Err.Raise(5, , "Value has wrong serialization: " & SerializeValue)
                                             End Try
                                         End If
-                                    Else
-                                        ReturnValue = DefaultValue
                                     End If
                             End Select
                         Else
