@@ -7,8 +7,9 @@ Public Class LoggingHelper
     Public Shared Sub LoadEmbeddedConfig(ByVal assemblyNamespace As String, ByVal configFileName As String, ByVal asm As Assembly)
         ' The resource name is built as namespace, dot, file name, which is the form used for
         ' embedded resource names.
-        Dim configResource = asm.GetManifestResourceStream(assemblyNamespace & "." & configFileName)
-        If configResource Is Nothing Then Throw New ArgumentException("Embedded resource not found: " & assemblyNamespace & "." & configFileName, "configFileName")
+        Dim resourceName As String = assemblyNamespace & "." & configFileName
+        Dim configResource = asm.GetManifestResourceStream(resourceName)
+        If configResource Is Nothing Then Throw New ArgumentException("Embedded resource not found: " & resourceName, "configFileName")
         log4net.Config.XmlConfigurator.Configure(configResource)
         configResource.Close()
     End Sub
